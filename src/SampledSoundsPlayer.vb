@@ -12,6 +12,8 @@ Public Class SampledSoundsPlayer
 		InitializeComponent()
 
 		'Add any initialization after the InitializeComponent() call
+		' Mono's DataGrid throws when it loses the focus before it has a data source.
+		btnLoad.Select()
 	End Sub
 
 	' Shared main
@@ -38,8 +40,8 @@ Public Class SampledSoundsPlayer
 
 		If dlgOpen.ShowDialog() = DialogResult.OK Then
 			SoundsMapFullFilename = dlgOpen.FileName
-			SoundsMapFilename = SoundsMapFullFilename.Substring(SoundsMapFullFilename.LastIndexOf("\") + 1)
-			SoundsMapPath = SoundsMapFullFilename.Substring(0, SoundsMapFullFilename.LastIndexOf("\"))
+			SoundsMapFilename = SoundsMapFullFilename.Substring(SoundsMapFullFilename.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
+			SoundsMapPath = SoundsMapFullFilename.Substring(0, SoundsMapFullFilename.LastIndexOf(System.IO.Path.DirectorySeparatorChar))
 
 			' Only the first load finds dsSounds empty, so the resize and key handlers are
 			' attached once. Later loads must release the old players first.
@@ -265,10 +267,10 @@ Public Class SampledSoundsPlayer
 
 		If dlgSave.ShowDialog() = DialogResult.OK Then
 			SoundsMapFullFilename = dlgSave.FileName
-			SoundsMapFilename = SoundsMapFullFilename.Substring(SoundsMapFullFilename.LastIndexOf("\") + 1)
+			SoundsMapFilename = SoundsMapFullFilename.Substring(SoundsMapFullFilename.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
 			' For "D:\kits\drums.xml" the name is "drums.xml" and the path is "D:\kits".
 			' Sounds are then looked for under "D:\kits\Sounds".
-			SoundsMapPath = SoundsMapFullFilename.Substring(0, SoundsMapFullFilename.LastIndexOf("\"))
+			SoundsMapPath = SoundsMapFullFilename.Substring(0, SoundsMapFullFilename.LastIndexOf(System.IO.Path.DirectorySeparatorChar))
 
 			' Temporarily create a new dataset with a single table
 			Dim SoundMapDataSet As New DataSet
