@@ -105,7 +105,7 @@ Partial Class SampledSoundsPlayer
 		Me.btnSave.Enabled = False
 		Me.btnSave.Location = New System.Drawing.Point(396, 8)
 		Me.btnSave.Name = "btnSave"
-		Me.btnSave.Size = New System.Drawing.Size(60, 20)
+		Me.btnSave.Size = New System.Drawing.Size(60, 22)
 		Me.btnSave.TabIndex = 2
 		Me.btnSave.Text = "Save"
 		'
@@ -113,7 +113,7 @@ Partial Class SampledSoundsPlayer
 		'
 		Me.btnLoad.Location = New System.Drawing.Point(12, 8)
 		Me.btnLoad.Name = "btnLoad"
-		Me.btnLoad.Size = New System.Drawing.Size(60, 20)
+		Me.btnLoad.Size = New System.Drawing.Size(60, 22)
 		Me.btnLoad.TabIndex = 3
 		Me.btnLoad.Text = "Load"
 		'

@@ -83,6 +83,8 @@ Public Class SampledSoundsPlayer
 		dtSounds.Columns.Add(RunningSoundsColumn)
 
 		dgSounds.DataSource = dtSounds.DefaultView
+		' Mono's DataGrid doesn't repaint when the table is committed, which the Status text relies on.
+		AddHandler dtSounds.DefaultView.ListChanged, Sub(sender, e) dgSounds.Invalidate()
 	End Sub
 
 	' --------------------------------------------------------------------------------
@@ -286,6 +288,8 @@ Public Class SampledSoundsPlayer
 			' Unchecking raises CheckedChanged, which reloads players from the new folder and
 			' re-enables keys.
 			chkEdit.Checked = False
+			' Under Mono the disabled Save button would keep the focus and swallow the keys.
+			dgSounds.Select()
 		End If
 	End Sub
 
