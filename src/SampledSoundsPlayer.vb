@@ -222,6 +222,8 @@ Public Class SampledSoundsPlayer
 			' mode builds fresh players from the edited file names.
 			RemoveHandler KeyDown, AddressOf SampledSoundsPlayer_KeyDown
 			StopAndUnloadPlayers()
+			' Mono's DataGrid makes room for its new row only on a reset, which this commit raises.
+			dtSounds.AcceptChanges()
 		Else
 			LoadPlayers()
 			AddHandler KeyDown, AddressOf SampledSoundsPlayer_KeyDown
@@ -289,7 +291,7 @@ Public Class SampledSoundsPlayer
 			' re-enables keys.
 			chkEdit.Checked = False
 			' Under Mono the disabled Save button would keep the focus and swallow the keys.
-			dgSounds.Select()
+			chkEdit.Select()
 		End If
 	End Sub
 
