@@ -2,9 +2,6 @@
 ' Each player keeps its media, play state and modes for real, with only the members that
 ' the program calls, and raises PlayStateChange later through the UI thread's message
 ' queue, as the real control's events arrive.
-Imports System.Collections.Generic
-Imports System.IO
-Imports System.Threading
 
 Public Enum WMPPlayState
 	wmppsUndefined = 0
