@@ -235,8 +235,10 @@ Public Class SampledSoundsPlayer
 	' --------------------------------------------------------------------------------
 	Private Sub StopAndUnloadPlayers()
 		Dim dr As DataRow
-		' Every row must hold a RunningSound here; a DBNull Status fails the cast.
+		' Every row but a deleted one must hold a RunningSound here; a DBNull Status fails the cast.
+		' Deleted rows stay in the table until it is committed, and their fields can't be read.
 		For Each dr In dtSounds.Rows
+			If dr.RowState = DataRowState.Deleted Then Continue For
 			Dim currentSound As RunningSound
 			currentSound = CType(CType(dr("Status"), RunningSound), RunningSound)
 			currentSound.Player.settings.setMode("LOOP", False)

@@ -190,7 +190,8 @@ Public Class SampledSoundsPlayerTests
 	End Sub
 
 	<Fact> Public Sub EditIgnoresKeysAndSkipsADeletedRow()
-		Load("drums", {"a.wav", "b.wav"}, {"One", "a.wav", "A"}, {"Two", "b.wav", "B"})
+		' No sound plays, so no player's state change commits the deletion before Edit is entered again.
+		Load("drums", {}, {"One", "a.wav", "A"}, {"Two", "b.wav", "B"})
 		Edit(True)
 		' A key handled here would fail on the unloaded player.
 		Press(Keys.A)
