@@ -351,7 +351,8 @@ Public Class RunningSound
 		' Assign link to the hosting record
 		Me.mHostingDataRow = drDatarow
 
-		Me.mSoundFilename = CType(Me.mHostingDataRow("Sound Filename"), String)
+		' A row with no file name, such as one just added in Edit, gets a player with no media.
+		Me.mSoundFilename = Me.mHostingDataRow("Sound Filename").ToString()
 		' Create player
 		Me.mPlayer = New WindowsMediaPlayerClass
 		Me.mPlayer.URL = SoundsMapPath & "\Sounds\" & Me.mSoundFilename

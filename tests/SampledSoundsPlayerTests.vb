@@ -127,11 +127,13 @@ Public Class SampledSoundsPlayerTests
 		Assert.False(Find(Of DataGrid)("dgSounds").ReadOnly)
 		Assert.True(IsDBNull(Rows()(0)("Status")))
 		Rows()(0)("Sound Filename") = "snare.wav"
+		CType(Find(Of DataGrid)("dgSounds").DataSource, DataView).Table.Rows.Add("Hat", Nothing, "H")
 		Edit(False)
 		Assert.True(Find(Of DataGrid)("dgSounds").ReadOnly)
-		Assert.Equal({"snare.wav"}, Sounds())
+		Assert.Equal({"snare.wav", ""}, Sounds())
+		Press(Keys.H)
 		Press(Keys.A)
-		Assert.Equal("► ", Statuses()(0))
+		Assert.Equal({"► ", ""}, Statuses())
 	End Sub
 
 	<Fact> Public Sub SaveWritesTheMapAndPlaysFromItsFolder()
