@@ -39,6 +39,16 @@ Public Class SampledSoundsPlayer
 		dlgOpen.Filter = "SoundsMap files (*.xml)|*.xml|All files (*.*)|*.*"
 
 		If dlgOpen.ShowDialog() = DialogResult.OK Then
+			' The chosen map is read before anything changes, so a file that can't be read or holds
+			' no SoundsList table is refused and the current map, its players and keys stay as they were.
+			Dim dsChosen As New DataSet
+			Try
+				dsChosen.ReadXml(dlgOpen.FileName, XmlReadMode.ReadSchema)
+				If dsChosen.Tables("SoundsList") Is Nothing Then Throw New DataException("No SoundsList table was found.")
+			Catch ex As Exception
+				MessageBox.Show(ex.Message, dlgOpen.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Exit Sub
+			End Try
 			SoundsMapFullFilename = dlgOpen.FileName
 			SoundsMapFilename = SoundsMapFullFilename.Substring(SoundsMapFullFilename.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
 			SoundsMapPath = SoundsMapFullFilename.Substring(0, SoundsMapFullFilename.LastIndexOf(System.IO.Path.DirectorySeparatorChar))

@@ -39,21 +39,24 @@ Public Class SampledSoundsPlayerTests
 		Choose("btnLoad", file)
 	End Sub
 
-	' Under Mono the file dialog is a form of its own: a timer types the name into it and accepts it.
-	' It opens in the file's folder, as Mono's choice, the last folder used, may be gone.
+	' Under Mono the file dialog is a form of its own: a timer types the name into it and accepts it,
+	' then accepts any message that follows. It opens in the file's folder, as Mono's choice, the last
+	' folder used, may be gone.
 	Private Sub Choose(ByVal button As String, ByVal file As String)
 		For Each dialog In {"dlgOpen", "dlgSave"}
 			CType(GetType(SampledSoundsPlayer).GetProperty(dialog, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Player), FileDialog).InitialDirectory = Path.GetDirectoryName(file)
 		Next
-		Dim timer As New Timer With {.Interval = 100}
-		AddHandler timer.Tick, Sub()
-			timer.Stop()
-			Dim shown = Application.OpenForms.Cast(Of Form)().First(Function(f) f IsNot Player)
-			shown.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-			CType(shown.AcceptButton, Button).PerformClick()
-		End Sub
-		timer.Start()
-		Find(Of Button)(button).PerformClick()
+		Using timer As New Timer With {.Interval = 100}
+			AddHandler timer.Tick, Sub()
+				Dim shown = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f IsNot Player AndAlso f.Visible)
+				If shown Is Nothing Then Return
+				Dim name = shown.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+				If name IsNot Nothing Then name.Text = file
+				CType(shown.AcceptButton, Button).PerformClick()
+			End Sub
+			timer.Start()
+			Find(Of Button)(button).PerformClick()
+		End Using
 		Application.DoEvents()
 	End Sub
 
@@ -96,6 +99,11 @@ Public Class SampledSoundsPlayerTests
 	End Sub
 
 	<Fact> Public Sub LoadGivesEachRowAPlayerOnItsSoundAndAMissingOneStaysSilent()
+		Dim notAMap = Path.Combine(Folder, "notamap.xml")
+		System.IO.File.WriteAllText(notAMap, "<NewDataSet />")
+		Choose("btnLoad", notAMap)
+		Assert.False(Find(Of CheckBox)("chkEdit").Enabled)
+		Press(Keys.A)
 		Load("drums", {"kick.wav"}, {"Kick", "kick.wav", "A"}, {"Snare", "snare.wav", "S"})
 		Assert.Equal("drums.xml - Sampled Sounds Player", Player.Text)
 		Assert.True(Find(Of CheckBox)("chkEdit").Enabled)
@@ -156,6 +164,11 @@ Public Class SampledSoundsPlayerTests
 		Load("drums", {"kick.wav"}, {"Kick", "kick.wav", "A"})
 		Press(Keys.A)
 		Dim old = CType(Rows()(0)("Status"), RunningSound)
+		Dim broken = Path.Combine(Folder, "broken.xml")
+		System.IO.File.WriteAllText(broken, "<NewDataSet>")
+		Choose("btnLoad", broken)
+		Assert.Equal("drums.xml - Sampled Sounds Player", Player.Text)
+		Assert.Equal("► ", Statuses()(0))
 		Load("bells", {"bell.wav"}, {"Bell", "bell.wav", "B"})
 		Assert.Equal(WMPPlayState.wmppsUndefined, old.Player.playState)
 		Assert.Equal("bells.xml - Sampled Sounds Player", Player.Text)
