@@ -180,7 +180,7 @@ Public Class SampledSoundsPlayer
 			'	do nothing
 		Else
 			Dim currentSound As RunningSound
-			currentSound = CType(CType(drSelectedSounds(0)("Status"), RunningSound), RunningSound)
+			currentSound = CType(drSelectedSounds(0)("Status"), RunningSound)
 
 			'	SHIFT-KEY toggles loop mode
 			If e.Shift = True Then
@@ -250,7 +250,7 @@ Public Class SampledSoundsPlayer
 		For Each dr In dtSounds.Rows
 			If dr.RowState = DataRowState.Deleted Then Continue For
 			Dim currentSound As RunningSound
-			currentSound = CType(CType(dr("Status"), RunningSound), RunningSound)
+			currentSound = CType(dr("Status"), RunningSound)
 			currentSound.Player.settings.setMode("LOOP", False)
 			currentSound.PlayerControls.stop()
 			currentSound.Player.close()
