@@ -48,11 +48,11 @@ Partial Class SampledSoundsPlayer
 		'dgSounds
 		'
 		Me.dgSounds.Anchor = (System.Windows.Forms.AnchorStyles.Bottom Or (System.Windows.Forms.AnchorStyles.Left Or (System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right)))
-		Me.dgSounds.CaptionFont = New System.Drawing.Font("Arial", 9.75!, CType(0, System.Drawing.FontStyle), System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+		Me.dgSounds.CaptionFont = New System.Drawing.Font("Arial", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.dgSounds.CaptionVisible = False
 		Me.dgSounds.DataMember = ""
-		Me.dgSounds.Font = New System.Drawing.Font("Arial", 9.75!, CType(1, System.Drawing.FontStyle), System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-		Me.dgSounds.HeaderFont = New System.Drawing.Font("Arial", 8.25!, CType(0, System.Drawing.FontStyle), System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+		Me.dgSounds.Font = New System.Drawing.Font("Arial", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+		Me.dgSounds.HeaderFont = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.dgSounds.HeaderForeColor = System.Drawing.SystemColors.ControlText
 		Me.dgSounds.Location = New System.Drawing.Point(12, 32)
 		Me.dgSounds.Name = "dgSounds"
