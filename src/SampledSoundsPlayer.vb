@@ -80,12 +80,12 @@ Public Class SampledSoundsPlayer
 	'	Load SoundsMap info from xml
 	'
 	' --------------------------------------------------------------------------------
-	Private Sub LoadSoundsMap(ByVal SoundsMapFilename As String)
+	Private Sub LoadSoundsMap(ByVal SoundsMapFullFilename As String)
 		dsSounds = New DataSet
 		' The file must carry its own schema with a SoundsList table holding Key and "Sound
 		' Filename" columns. CreateGridStyle sizes columns by position, so their order
 		' matters.
-		dsSounds.ReadXml(SoundsMapFilename, XmlReadMode.ReadSchema)
+		dsSounds.ReadXml(SoundsMapFullFilename, XmlReadMode.ReadSchema)
 
 		dtSounds = dsSounds.Tables("SoundsList")
 		Dim RunningSoundsColumn As DataColumn = New DataColumn("Status", System.Type.GetType("SampledSoundsPlayer.RunningSound"))
